@@ -134,7 +134,7 @@ Public Class Form1
                 MyKey.SetValue("Folder", TB_Folder.Text, Microsoft.Win32.RegistryValueKind.String)
                 ' The checkbox state is stored as the string "True" or "False" and converted back
                 ' to a Boolean when read in LoadSettings.
-                MyKey.SetValue("UseSubFolders", CB_UseSubFolders.Checked, Microsoft.Win32.RegistryValueKind.String)
+                MyKey.SetValue("UseSubFolders", CStr(CB_UseSubFolders.Checked), Microsoft.Win32.RegistryValueKind.String)
             End Using
         Catch ex As Exception
             MsgBox(ex.ToString, MsgBoxStyle.Critical, "SaveSettings")
