@@ -14,6 +14,7 @@ Public Class Form1
     Private Screens As New List(Of Form2)
     Private FileList As New List(Of String)
     Private WithEvents WaitToExit As New Timer
+    Private ScrMode As Boolean
     Public Const WM_HOTKEY = &H312
     Public Const WM_PASTE = &H302
     Public HotKeyID As IntPtr = 22
@@ -28,7 +29,8 @@ Public Class Form1
         BIUI.Text = "Release build: " & "2026-09-08"
         Me.Icon = hIcons.GetApplicationIcon(Me.Icon)
         LoadSettings()
-        If RunAsScr() Then
+        ScrMode = RunAsScr()
+        If ScrMode Then
             ' The settings form is moved off-screen and disabled in screensaver mode. Playback
             ' happens only in the Form2 windows.
             Me.Location = New Point(65535, 65535)
@@ -59,7 +61,7 @@ Public Class Form1
     End Sub
 
     Private Sub Form1_FormClosing(sender As System.Object, e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-        If RunAsScr() Then
+        If ScrMode Then
             ' The files not yet played are saved so the next run continues the same pass instead
             ' of rescanning.
             FileListSave(FileList)
@@ -246,7 +248,7 @@ Public Class Form1
                 End If
                 ' A random entry is played and then removed, so no file repeats until the list is
                 ' empty and FillFileList rescans the folder.
-                Dim i As Integer = R.Next(0, FileList.Count - 1)
+                Dim i As Integer = R.Next(0, FileList.Count)
                 S.PlayFile(FileList(i), V)
                 FileList.RemoveAt(i)
             End If

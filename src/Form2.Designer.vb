@@ -47,6 +47,7 @@ Partial Class Form2
     Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.None
     Me.Name = "Form2"
     Me.ShowInTaskbar = False
+    Me.StartPosition = System.Windows.Forms.FormStartPosition.Manual
     Me.Text = "hAVscr"
     CType(Me.WMP, System.ComponentModel.ISupportInitialize).EndInit()
     Me.ResumeLayout(False)
