@@ -1,0 +1,49 @@
+Imports NUnit.Framework
+
+Public Class ScreensaverTests
+
+  ''' <summary>
+  ''' A mouse move ends /s, and the files not yet shown, one a screen, are saved as FileList: only
+  ''' pictures of the listed types that are not hidden, from "sub" only with Use subfolders.
+  ''' </summary>
+  <TestCase(True), TestCase(False)>
+  Public Sub MouseMoveEndsItAndSavesTheFilesNotShown(UseSubFolders As Boolean)
+    Dim Home As String = NewFolder(), Folder As String = NewFolder()
+    Dim Wanted As List(Of String) = PictureFolder(Folder, UseSubFolders)
+    SaveSettings(Home, Folder, UseSubFolders)
+    Dim P As Process = Start(Home, "/s")
+    Try
+      ' Each window covers its screen; they lie at 0,0 on this display.
+      StringAssert.Contains("-geometry " & Screen.PrimaryScreen.Bounds.Width & "x" & Screen.PrimaryScreen.Bounds.Height & "+0+0", Run("xwininfo", "-id " & WaitWindow("^hAVscr$")))
+      Threading.Thread.Sleep(2000)
+      Assert.IsFalse(P.HasExited)
+      XDo("mousemove_relative 9 9")
+      Assert.IsTrue(P.WaitForExit(3000))
+    Finally
+      Finish(P)
+    End Try
+    Dim Left As List(Of String) = SavedFileList(Home)
+    Assert.AreEqual(Wanted.Count - Screen.AllScreens.Length, Left.Count)
+    CollectionAssert.IsSubsetOf(Left, Wanted)
+  End Sub
+
+  <Test>
+  Public Sub NShowsTheNextFileOnEveryScreenWithoutClosing()
+    Dim Home As String = NewFolder(), Folder As String = NewFolder()
+    Dim Wanted As List(Of String) = PictureFolder(Folder, True)
+    SaveSettings(Home, Folder, True)
+    Dim P As Process = Start(Home, "/s")
+    Try
+      WaitWindow("^hAVscr$")
+      Threading.Thread.Sleep(2000)
+      XDo("key n")
+      Assert.IsFalse(P.WaitForExit(2000))
+      XDo("mousemove_relative 9 9")
+      Assert.IsTrue(P.WaitForExit(3000))
+    Finally
+      Finish(P)
+    End Try
+    Assert.AreEqual(Wanted.Count - 2 * Screen.AllScreens.Length, SavedFileList(Home).Count)
+  End Sub
+
+End Class
