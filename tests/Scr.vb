@@ -109,11 +109,12 @@ Module Scr
     Return Saved(Home)("FileList").Elements("string").Select(Function(S) S.Value).ToList
   End Function
 
-  Public Sub SaveSettings(Home As String, Folder As String, UseSubFolders As Boolean)
+  Public Sub SaveSettings(Home As String, Folder As String, UseSubFolders As Boolean, ParamArray FileList As String())
     Directory.CreateDirectory(Path.GetDirectoryName(ValuesFile(Home)))
     Call <values>
            <value name="Folder" type="string"><%= Folder %></value>
            <value name="UseSubFolders" type="string"><%= UseSubFolders %></value>
+           <value name="FileList" type="string-array"><%= From F In FileList Select <string><%= F %></string> %></value>
          </values>.Save(ValuesFile(Home))
   End Sub
 End Module

@@ -28,6 +28,24 @@ Public Class ScreensaverTests
   End Sub
 
   <Test>
+  Public Sub TheNextStartGoesOnWithTheFilesLeft()
+    Dim Home As String = NewFolder(), Folder As String = NewFolder()
+    Dim Left As List(Of String) = PictureFolder(Folder, True).Take(Screen.AllScreens.Length + 1).ToList
+    SaveSettings(Home, Folder, True, Left.ToArray)
+    Dim P As Process = Start(Home, "/s")
+    Try
+      WaitWindow("^hAVscr$")
+      Threading.Thread.Sleep(2000)
+      XDo("mousemove_relative 9 9")
+      Assert.IsTrue(P.WaitForExit(3000))
+    Finally
+      Finish(P)
+    End Try
+    Assert.AreEqual(1, SavedFileList(Home).Count)
+    CollectionAssert.IsSubsetOf(SavedFileList(Home), Left)
+  End Sub
+
+  <Test>
   Public Sub NShowsTheNextFileOnEveryScreenWithoutClosing()
     Dim Home As String = NewFolder(), Folder As String = NewFolder()
     Dim Wanted As List(Of String) = PictureFolder(Folder, True)

@@ -37,8 +37,7 @@ Public Class AxWindowsMediaPlayer
   End Sub
 
   Friend Sub Play()
-    ShowPicture(Nothing)
-    If Array.IndexOf(PictureTypes, IO.Path.GetExtension(URL).ToLower) <> -1 Then ShowPicture(Image.FromFile(URL))
+    ShowPicture(If(Array.IndexOf(PictureTypes, IO.Path.GetExtension(URL).ToLower) <> -1, Image.FromFile(URL), Nothing))
   End Sub
 
   Friend Sub ShowPicture(NewPicture As Image)
