@@ -21,7 +21,6 @@ Public Class AxWindowsMediaPlayer
 
   Public Sub New()
     Ctlcontrols = New WMPControls(Me)
-    DoubleBuffered = True
   End Sub
 
   Public ReadOnly Property currentMedia As WMPMedia
