@@ -115,8 +115,11 @@ Public Class hUserActivity
     If (lastActiveInput.cbSize = 0) Then lastActiveInput.cbSize = CUInt(Marshal.SizeOf(lastActiveInput))
     If GetLastInputInfo(lastActiveInput) Then
       Dim Last_ms As ULong = lastActiveInput.dwTime
-      Dim Current_ms As ULong = hWin32.GetTickCount64()
-      ' Returns 0 when the call fails or the input time is not below the current tick count.
+      ' dwTime is a 32-bit tick count, so only the low 32 bits of the current count are compared,
+      ' and a count that has wrapped since the input is carried past 2^32.
+      Dim Current_ms As ULong = hWin32.GetTickCount64() And UInteger.MaxValue
+      If (Last_ms > Current_ms) Then Current_ms += &H100000000UL
+      ' Returns 0 when the call fails or the input time is the current tick count.
       If (Last_ms < Current_ms) Then
         Return (Current_ms - Last_ms)
       End If

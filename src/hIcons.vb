@@ -60,7 +60,9 @@ Public Class hIcons
     '--- use default icon/exe if icon file does not extract an image
     Try
       If (PathName.Length > 0) Then
-        bmp = Icon.ExtractAssociatedIcon(PathName).ToBitmap
+        Using ico As Icon = Icon.ExtractAssociatedIcon(PathName)
+          bmp = ico.ToBitmap
+        End Using
       Else
         ' Routes an empty path into the same fallback as an extraction error; its empty message is
         ' added to Errors.
@@ -69,8 +71,9 @@ Public Class hIcons
     Catch ex As Exception  '(UNAUTHORIZED ACCESS EXCEPTION = CANNOT DRAW BITMAP!!!)
       If Errors IsNot Nothing Then Errors.Add(ex.Message)
       If DefaultIcon IsNot Nothing Then
-        Using ms As New System.IO.MemoryStream(DefaultIcon)
-          bmp = CType(Image.FromStream(ms), Bitmap)
+        ' The image is copied, as an image read from a stream needs that stream for its whole life.
+        Using ms As New System.IO.MemoryStream(DefaultIcon), img As Image = Image.FromStream(ms)
+          bmp = New Bitmap(img)
           Return bmp
         End Using
       Else
@@ -89,9 +92,9 @@ Public Class hIcons
 
   Public Shared Function GetDefault(Width As Integer, Height As Integer) As Bitmap
     Dim bmp As New Bitmap(Width, Height)
-    Using g As Graphics = Graphics.FromImage(bmp)
+    Using g As Graphics = Graphics.FromImage(bmp), f As New Font("Comic", 9, FontStyle.Bold)
       g.Clear(Color.Blue)
-      g.DrawString("?", New Font("Comic", 9, FontStyle.Bold), Brushes.White, New RectangleF(0, 0, bmp.Width, bmp.Height))
+      g.DrawString("?", f, Brushes.White, New RectangleF(0, 0, bmp.Width, bmp.Height))
       Return bmp
     End Using
   End Function

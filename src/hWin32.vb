@@ -49,7 +49,9 @@ Public Class hWin32
     End Function
 
     Public Shared Function GetLastErrorMessage() As String
-        Return GetErrorMessage(GetLastError)
+        ' The runtime keeps the error of the last call made with SetLastError; calling GetLastError
+        ' itself could read a value that the runtime has overwritten since.
+        Return GetErrorMessage(Marshal.GetLastWin32Error)
     End Function
 
     ''' <summary>
@@ -92,9 +94,9 @@ Public Class hWin32
 
     Public Shared Function IsWindowCloaked(WindowHandle As IntPtr) As Boolean
         Dim pCloaked As IntPtr = IntPtr.Zero
-        ' The attribute is a DWORD, and any nonzero value means the window is cloaked. pCloaked
-        ' starts at zero so the unused upper bytes stay zero on 64-bit.
-        If DwmGetWindowAttribute(WindowHandle, DWMWA_CLOAKED, pCloaked, IntPtr.Size) = S_OK Then
+        ' The attribute is a DWORD, so 4 bytes are asked for, and any nonzero value means the window
+        ' is cloaked. pCloaked starts at zero so the unused upper bytes stay zero on 64-bit.
+        If DwmGetWindowAttribute(WindowHandle, DWMWA_CLOAKED, pCloaked, 4) = S_OK Then
             Return pCloaked <> IntPtr.Zero
         Else
             ' If the query fails, the window is reported as not cloaked.
