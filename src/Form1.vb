@@ -26,7 +26,7 @@ Public Class Form1
    ByVal vk As Integer) As Integer
 
     Private Sub Form1_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
-        BIUI.Text = "Release build: " & "2026-09-08"
+        BIUI.Text = GetBuildInfo
         Me.Icon = hIcons.GetApplicationIcon(Me.Icon)
         LoadSettings()
         ScrMode = RunAsScr()
