@@ -51,8 +51,8 @@ Public Class Form1
             CheckUserActiveTimer.Start()
             WaitToExit.Stop()
             WaitToExit.Interval = 500
-            ' No modifiers and virtual key &H4E, the N key named in Label2.
-            RegisterHotKey(Me.Handle, HotKeyID, CType(0, UInteger), &H4E)
+            ' No modifiers, and the N key named in Label2.
+            RegisterHotKey(Me.Handle, HotKeyID, 0, Keys.N)
         Else
             CheckOnScreensTimer.Stop()
             Me.TopMost = True
@@ -71,7 +71,7 @@ Public Class Form1
 
     Private Function RunAsScr() As Boolean
         ' Without a switch there is nothing to run, so help is shown and the program exits.
-        If CType(Environment.GetCommandLineArgs, IEnumerable(Of String)).Count < 2 Then
+        If Environment.GetCommandLineArgs.Length < 2 Then
             ShowHelp()
             Application.Exit()
             Return False
