@@ -80,7 +80,7 @@ Public Class Form1
         ' tested.
         If Environment.GetCommandLineArgs(1).ToLower.StartsWith("/p") Then
             Application.Exit()
-            Return Nothing
+            Return False
         ElseIf Environment.GetCommandLineArgs(1).ToLower.StartsWith("/s") Then
             Return True
         ElseIf Environment.GetCommandLineArgs(1).ToLower.StartsWith("/c") Then
@@ -88,7 +88,7 @@ Public Class Form1
         Else
             ShowHelp()
             Application.Exit()
-            Return Nothing
+            Return False
         End If
     End Function
 
